@@ -1,0 +1,2 @@
+Public Class PdfMergeStamp
+End Class
