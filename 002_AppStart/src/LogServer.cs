@@ -4,7 +4,7 @@ using System.Diagnostics;
 using System.Reflection;
 using System.Security.Principal;
 
-namespace AppStart
+namespace Generic.Log.Server
 {
     public class LogServer
     {
@@ -53,6 +53,62 @@ namespace AppStart
                                 string.Join(",", sExtraData);
 
                 SaveDataInFile(sAssemblySource, sEventLogLine, FileType.EventFile);
+            }
+            catch (Exception) {
+            }
+        }
+
+        #endregion
+
+        #region ERROR TRACE
+
+        /// <summary>
+        /// Save an error trace with the description, assembly, class, method and line of the exception
+        /// </summary>
+        /// <param name="sExtraData">Extra information traced in the STATEMENT column, joined with ','</param>
+        public static void SaveErrorInLogFile(Exception oException, params string[] sExtraData)
+        {
+            try
+            {
+                string sAssembly = "";
+                string sClass    = "";
+                string sMethod   = "";
+                MethodBase oMethod = oException.TargetSite;
+                StackFrame oFrame  = new StackTrace(oException, true).GetFrame(0);
+
+                if (oMethod != null && oMethod.DeclaringType != null)
+                {
+                    sAssembly = oMethod.DeclaringType.Assembly.GetName().Name;
+                    sClass    = oMethod.DeclaringType.FullName;
+                    sMethod   = oMethod.Name;
+                }
+
+                SaveErrorLine(oException.Message, sAssembly, sClass, sMethod,
+                              oFrame == null ? "" : oFrame.GetFileLineNumber().ToString(),
+                              string.Join(",", sExtraData));
+            }
+            catch (Exception) {
+            }
+        }
+
+        /// <summary>
+        /// Save an error trace with its description only
+        /// </summary>
+        public static void SaveErrorInLogFile(string sErrorDescription)
+        {
+            SaveErrorLine(sErrorDescription, "", "", "", "", "");
+        }
+
+        private static void SaveErrorLine(string sDescription, string sAssembly, string sClass,
+                                          string sMethod, string sLine, string sStatement)
+        {
+            try
+            {
+                string sErrorLogLine = GetLogLineHeader() +
+                                       sDescription + '\t' + sAssembly + '\t' + sClass + '\t' +
+                                       sMethod + '\t' + sLine + '\t' + sStatement;
+
+                SaveDataInFile(AppDomain.CurrentDomain.FriendlyName, sErrorLogLine, FileType.ErrorFile);
             }
             catch (Exception) {
             }
@@ -124,7 +180,7 @@ namespace AppStart
             {
                 Assembly oAssembly = Assembly.GetCallingAssembly();
 
-                sAssemblyPath      = Path.GetDirectoryName(oAssembly.CodeBase).Substring(6);
+                sAssemblyPath      = Path.GetDirectoryName(new Uri(oAssembly.CodeBase).LocalPath);
                 sLogFolder         = sAssemblyPath + LOG_FOLDER;
 
                 if (!Directory.Exists(sLogFolder))
@@ -270,12 +326,12 @@ namespace AppStart
 
             try
             {
-                sSufix = sLogFileName.Substring(0, sLogFileName.Length - EXT_FILE.Length) + "_" +
-                         DateTime.Now.ToString() + EXT_FILE;
+                sSufix = DateTime.Now.ToString();
 
                 sSufix = sSufix.Replace("/", "_");
                 sSufix = sSufix.Replace(":", "_");
-                sSufix = sSufix.Replace(@"_\", @":\");
+                sSufix = sLogFileName.Substring(0, sLogFileName.Length - EXT_FILE.Length) + "_" +
+                         sSufix + EXT_FILE;
 
                 File.Copy(sLogFileName, sSufix, true);
                 bKeepTrying = false;

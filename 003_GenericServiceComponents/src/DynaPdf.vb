@@ -116,7 +116,7 @@ Public Class DynaPdf
                               ByVal ErrType As Integer, ByRef DoBreak As Boolean) _
                               Handles m_oCPDF.PDFError
         LogServer.SaveErrorInLogFile(Description)
-        Dim oLogException As LogSavedException = Nothing
+        Dim oLogException As LogSavedException = New LogSavedException
         Throw oLogException
     End Sub
 

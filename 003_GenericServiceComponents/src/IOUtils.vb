@@ -641,6 +641,22 @@ Partial Public Class IOUtils
     End Function
 
 
+    ''' <summary>
+    ''' Devuelve el número de archivos que hay en una carpeta y todos los subniveles
+    ''' que existen en dicha carpeta
+    ''' </summary>
+    ''' <param name="sPath">Ruta en la que nos posicionamos</param>
+    ''' <param name="sFileName">Comienzo del nombre de los elementos que deseamos contar; "" para todos</param>
+    ''' <param name="sExtension">Extensión de los elementos que deseamos contar; "" para todas</param>
+    Public Shared Function DirectoryFilesCount(ByVal sPath As String, ByVal sFileName As String, ByVal sExtension As String) As Integer
+        Try
+            Return Directory.GetFiles(sPath, sFileName & "*" & sExtension, SearchOption.AllDirectories).Length
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+
     Public Shared Function dTableHashesFiles(ByVal arrayfiles As ArrayList) As DataTable
         Dim oDtable As DataTable
         Dim oDfila As DataRow
@@ -836,6 +852,24 @@ Partial Public Class IOUtils
     Public Shared Sub DeleteFilesWithExtensionInDirectories(ByVal sPath As String, ByVal sSearchPattern As String)
         Try
             DeleteFilesWithExtensionInDirectories(sPath, sSearchPattern, True)
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Borra los archivos que cumplen el patrón sSearchPattern en la ruta y, si bRecursive es True, en todas sus subcarpetas.
+    ''' </summary>
+    Public Shared Sub DeleteFilesWithExtensionInDirectories(ByVal sPath As String, ByVal sSearchPattern As String, ByVal bRecursive As Boolean)
+        Dim iSearchOption As SearchOption = SearchOption.TopDirectoryOnly
+
+        Try
+            If bRecursive Then
+                iSearchOption = SearchOption.AllDirectories
+            End If
+            For Each sFile As String In Directory.GetFiles(sPath, sSearchPattern, iSearchOption)
+                File.Delete(sFile)
+            Next
         Catch ex As Exception
             Throw ex
         End Try

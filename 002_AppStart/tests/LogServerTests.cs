@@ -1,0 +1,51 @@
+using System;
+using System.IO;
+using Generic.Log.Server;
+using Xunit;
+
+public class LogServerTests
+{
+    private static string LogFile(string sPrefix)
+    {
+        return Path.Combine(Path.GetDirectoryName(new Uri(typeof(LogServer).Assembly.CodeBase).LocalPath), "log",
+                            sPrefix + AppDomain.CurrentDomain.FriendlyName + ".TSV");
+    }
+
+    [Fact]
+    public void EventAndErrorLinesGoUnderTheirHeaders()
+    {
+        File.Delete(LogFile("Events_"));
+        File.Delete(LogFile(""));
+
+        LogServer.SaveEventInLogFile("event one", "server", "account");
+        try { throw new InvalidOperationException("boom"); }
+        catch (Exception oEx) { LogServer.SaveErrorInLogFile(oEx, "statement"); }
+
+        string[] sEvents = File.ReadAllLines(LogFile("Events_"));
+        Assert.EndsWith("DESCRIPTION\tCOMMENTS", sEvents[0]);
+        Assert.EndsWith("event one\tserver,account", sEvents[1]);
+
+        string[] sErrors = File.ReadAllLines(LogFile(""));
+        Assert.EndsWith("DESCRIPTION\tASSEMBLY\tCLASS/MODULE\tMETHOD\tLINE\tSTATEMENT", sErrors[0]);
+        string[] sColumns = sErrors[1].Split('\t');
+        Assert.Equal(new[] { "boom", "Generic.Log.Tests", "LogServerTests", "EventAndErrorLinesGoUnderTheirHeaders" },
+                     new[] { sColumns[5], sColumns[6], sColumns[7], sColumns[8] });
+        Assert.Equal("statement", sColumns[10]);
+    }
+
+    [Fact]
+    public void EventFilePastItsMaximumIsKeptAsideAndStartedAgain()
+    {
+        string sLogFolder = Path.GetDirectoryName(LogFile(""));
+        foreach (string sFile in Directory.GetFiles(sLogFolder, "Events_*"))
+            File.Delete(sFile);
+
+        LogServer.SaveEventInLogFile(new string('x', 524288));
+        LogServer.SaveEventInLogFile("after");
+
+        Assert.Single(Directory.GetFiles(sLogFolder, "Events_*_*.TSV"));
+        string[] sEvents = File.ReadAllLines(LogFile("Events_"));
+        Assert.Equal(2, sEvents.Length);
+        Assert.EndsWith("after\t", sEvents[1]);
+    }
+}
