@@ -375,7 +375,7 @@ Public Class ZipManager
                 ' If the root text is not found, the level keeps its default of 0 for this call.
                 If iInitialFolderPosition > -1 Then
                     sFilePathWithoutFolder = sFolderPath.Remove(iInitialFolderPosition, sInitialFolderPath.Length)
-                    iEntryLevel = sFilePathWithoutFolder.Split(New Char() {"\"c}).Length - 1
+                    iEntryLevel = sFilePathWithoutFolder.Split(New Char() {System.IO.Path.DirectorySeparatorChar}).Length - 1
                 End If
             Else
                 iEntryLevel = 0

@@ -4,7 +4,6 @@ Imports System.IO
 Imports System.IO.Compression
 
 Public Enum CompressionLevelEnum
-    NoCompression = 0
     BestCompression = 9
 End Enum
 
@@ -127,18 +126,14 @@ Public Class C1ZipEntryCollection
     Public Sub Add(ByVal sFileName As String, ByVal iPathLevels As Integer)
         Dim sParts() As String = Path.GetFullPath(sFileName).Split(Path.DirectorySeparatorChar)
         Dim sEntryName As String = String.Join("/", sParts, sParts.Length - 1 - iPathLevels, iPathLevels + 1)
-        Dim iLevel As CompressionLevel = CompressionLevel.Optimal
         Dim oBuffer(BUFFER_SIZE - 1) As Byte
         Dim iRead As Integer
 
-        If m_oZip.CompressionLevel = CompressionLevelEnum.NoCompression Then
-            iLevel = CompressionLevel.NoCompression
-        End If
         Using oArchive As ZipArchive = oOpen(ZipArchiveMode.Update)
             If oArchive.GetEntry(sEntryName) IsNot Nothing Then
                 oArchive.GetEntry(sEntryName).Delete()
             End If
-            Using oSource As FileStream = File.OpenRead(sFileName), oTarget As Stream = oArchive.CreateEntry(sEntryName, iLevel).Open()
+            Using oSource As FileStream = File.OpenRead(sFileName), oTarget As Stream = oArchive.CreateEntry(sEntryName, CompressionLevel.Optimal).Open()
                 iRead = oSource.Read(oBuffer, 0, BUFFER_SIZE)
                 Do While iRead > 0
                     oTarget.Write(oBuffer, 0, iRead)
