@@ -2,7 +2,7 @@
 """Stand-in for the SMS provider that Sms.Send calls over HTTP: a small server on 127.0.0.1.
 
 Usage: python3 sms_provider.py PORT MESSAGES_FILE
-Each GET that carries phone, text, login and vdigest is recorded as one tab-separated line in
+Each GET that carries phone, text, login and vdigest, none of them empty, is recorded as one tab-separated line in
 MESSAGES_FILE and answered "OK"; a request that lacks one of them is answered with an error text.
 """
 import sys
@@ -14,7 +14,7 @@ FIELDS = ("phone", "text", "login", "vdigest")
 
 class SmsHandler(BaseHTTPRequestHandler):
     def do_GET(self):
-        query = parse_qs(urlsplit(self.path).query, keep_blank_values=True)
+        query = parse_qs(urlsplit(self.path).query)
         missing = [name for name in FIELDS if name not in query]
         if missing:
             answer = "ERROR missing " + ",".join(missing)

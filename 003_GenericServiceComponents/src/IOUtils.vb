@@ -102,9 +102,9 @@ Partial Public Class IOUtils
             If bRecursive Then
                 arrayDir = Directory.GetDirectories(sSourceDir)
                 For i = 0 To arrayDir.GetUpperBound(0)
-                    ' The text after the last backslash is the entry name; "C:\src\sub" yields
+                    ' The text after the last separator is the entry name; "C:\src\sub" yields
                     ' "sub".
-                    iDirectoryPosition = arrayDir(i).LastIndexOf("\")
+                    iDirectoryPosition = arrayDir(i).LastIndexOf(Path.DirectorySeparatorChar)
                     'Crea el directorio
                     sDirToCopy = arrayDir(i).Substring(iDirectoryPosition + 1, arrayDir(i).Length - (iDirectoryPosition + 1))
                     ' CreateDirectory does nothing if the folder already exists. Subfolders
@@ -117,7 +117,7 @@ Partial Public Class IOUtils
 
             arrayFile = Directory.GetFiles(sSourceDir)
             For i = 0 To arrayFile.GetUpperBound(0)
-                iDirectoryPosition = arrayFile(i).LastIndexOf("\")
+                iDirectoryPosition = arrayFile(i).LastIndexOf(Path.DirectorySeparatorChar)
                 'Copia el archivo
                 sFileToCopy = arrayFile(i).Substring(iDirectoryPosition + 1, arrayFile(i).Length - (iDirectoryPosition + 1))
                 ' Existing destination files are overwritten. The destination root is not

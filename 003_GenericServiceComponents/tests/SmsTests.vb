@@ -1,19 +1,19 @@
-Imports System.Configuration
 Imports System.IO
-Imports System.Net
 Imports System.Security.Cryptography
-Imports System.Threading.Tasks
 Imports Generic.Log
 Imports Xunit
-
-' One test changes the UrlSmsProvider setting for a while: no other test may read the settings then.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Needs stubs/sms_provider.py listening where UrlSmsProvider points, recording into the file
 ''' named by GENERIC_SMS_LOG (test.sh starts it).
 ''' </summary>
 Public Class SmsTests
+    Public Sub New()
+        ' In the test runner's AppDomain, Mono's System.Web loads its own settings on the first
+        ' UrlEncode and hides those of the test assembly from then on; the default encoder spares that.
+        System.Web.Util.HttpEncoder.Current = System.Web.Util.HttpEncoder.Default
+    End Sub
+
     Private Function oSms(ByVal sMessage As String) As Sms
         Return New Sms With {.TargetPhoneNumber = "600111222", .Message = sMessage, .Login = "user", .Password = "secret"}
     End Function
@@ -30,21 +30,9 @@ Public Class SmsTests
 
     <Fact>
     Public Sub ReplyOtherThanOkEndsInLogSavedException()
-        Dim sProvider As String = ConfigurationManager.AppSettings("UrlSmsProvider")
-        Dim oListener As New HttpListener
-        oListener.Prefixes.Add("http://127.0.0.1:8767/")
-        oListener.Start()
-        Task.Run(Sub()
-                     Dim oContext As HttpListenerContext = oListener.GetContext()
-                     oContext.Response.OutputStream.Write(Text.Encoding.ASCII.GetBytes("KO"), 0, 2)
-                     oContext.Response.Close()
-                 End Sub)
-        ConfigurationManager.AppSettings.Set("UrlSmsProvider", "http://127.0.0.1:8767/sms")
-        Try
-            Assert.Throws(Of LogSavedException)(Sub() oSms("hola").Send())
-        Finally
-            ConfigurationManager.AppSettings.Set("UrlSmsProvider", sProvider)
-            oListener.Stop()
-        End Try
+        Dim oRefused As Sms = oSms("hola")
+        oRefused.Login = ""
+
+        Assert.Throws(Of LogSavedException)(Sub() oRefused.Send())
     End Sub
 End Class
