@@ -1,5 +1,8 @@
 using System;
+using System.Diagnostics;
 using System.IO;
+using System.Linq;
+using Generic.Log.Client;
 using Generic.Log.Server;
 using Xunit;
 
@@ -47,5 +50,29 @@ public class LogServerTests
         string[] sEvents = File.ReadAllLines(LogFile("Events_"));
         Assert.Equal(2, sEvents.Length);
         Assert.EndsWith("after\t", sEvents[1]);
+    }
+
+    [Fact]
+    public void RemoteEventEndsInTheEventFile()
+    {
+        LogClient.SaveEventInRemoteLogFile("remote event");
+
+        Assert.EndsWith("remote event\t", File.ReadAllLines(LogFile("Events_")).Last());
+    }
+
+    /// <summary>
+    /// Mono keeps the machine event log as files in the folder that MONO_EVENTLOG_TYPE=local:FOLDER names
+    /// </summary>
+    [Fact]
+    public void MachineLogEntryIsWritten()
+    {
+        Assert.StartsWith("local:", Environment.GetEnvironmentVariable("MONO_EVENTLOG_TYPE"));
+        string sMessage = "machine entry " + Guid.NewGuid();
+
+        LogServer.SaveInMachineApplicationLog("GenericLogTests", sMessage, EventLogEntryType.Warning, 7);
+
+        EventLogEntry oEntry = new EventLog("Application").Entries.Cast<EventLogEntry>().Single(o => o.Message == sMessage);
+        Assert.Equal(new object[] { "GenericLogTests", EventLogEntryType.Warning, 7L },
+                     new object[] { oEntry.Source, oEntry.EntryType, oEntry.InstanceId });
     }
 }

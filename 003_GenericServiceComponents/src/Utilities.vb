@@ -273,6 +273,9 @@ Public Class Utilities
                     sTabla = sTabla & vbTab
                 End If
             Next
+            If dtable.Rows.Count > 0 Then
+                sTabla = sTabla & vbNewLine
+            End If
             For i = 0 To dtable.Rows.Count - 1
                 j = 0
                 For j = 0 To dtable.Columns.Count - 1

@@ -22,10 +22,10 @@ Public Class WebAppPath
         Dim iPos As Integer
         Try
             sPath = GetPhysicalPageFullPath(oRequest)
-            ' Example: C:\site\pages\a.aspx gives C:\site\pages\. With no backslash, LastIndexOf
+            ' Example: C:\site\pages\a.aspx gives C:\site\pages\. With no separator, LastIndexOf
             ' returns -1 and Substring throws, which is logged below.
-            iPos = sPath.LastIndexOf("\")
-            sTemp = sPath.Substring(0, iPos) & "\"
+            iPos = sPath.LastIndexOf(IO.Path.DirectorySeparatorChar)
+            sTemp = sPath.Substring(0, iPos) & IO.Path.DirectorySeparatorChar
             Return sTemp
         Catch eEx As LogSavedException
             ' Already logged further down, so it is passed on unchanged rather than logged a
@@ -68,7 +68,7 @@ Public Class WebAppPath
         Dim sPath, sFile As String
         Try
             sPath = GetPhysicalPageFullPath(oRequest)
-            sFile = IOUtils.GetFileNameFromPath(sPath)
+            sFile = IOUtils.GetFileNameFromPath(sPath.Replace(IO.Path.DirectorySeparatorChar, "\"c))
             Return sFile
         Catch eEx As LogSavedException
             Throw eEx
