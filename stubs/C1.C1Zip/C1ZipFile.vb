@@ -130,9 +130,7 @@ Public Class C1ZipEntryCollection
         Dim iRead As Integer
 
         Using oArchive As ZipArchive = oOpen(ZipArchiveMode.Update)
-            If oArchive.GetEntry(sEntryName) IsNot Nothing Then
-                oArchive.GetEntry(sEntryName).Delete()
-            End If
+            oArchive.GetEntry(sEntryName)?.Delete()
             Using oSource As FileStream = File.OpenRead(sFileName), oTarget As Stream = oArchive.CreateEntry(sEntryName, CompressionLevel.Optimal).Open()
                 iRead = oSource.Read(oBuffer, 0, BUFFER_SIZE)
                 Do While iRead > 0

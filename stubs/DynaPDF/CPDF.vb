@@ -35,7 +35,6 @@ Partial Class CPDF
     Private m_sOutputFile As String
     Private m_oDocument As PdfDocument
     Private m_oImport As PdfDocument
-    Private m_iImportFlags As TImportFlags
     Private m_iPageCoords As TPageCoord
     Private m_oPage As PdfPage
     ' Handles of the fields and actions created: their index in this list
@@ -64,8 +63,10 @@ Partial Class CPDF
         End Try
     End Function
 
+    ''' <summary>
+    ''' Pages are always imported whole, as ifImportAll asks
+    ''' </summary>
     Public Sub SetImportFlags(ByVal iFlags As TImportFlags)
-        m_iImportFlags = iFlags
     End Sub
 
     Public Sub SetPageCoords(ByVal iPageCoords As TPageCoord)
