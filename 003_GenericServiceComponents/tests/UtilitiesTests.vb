@@ -53,8 +53,8 @@ Public Class UtilitiesTests
         Utilities.ExecuteCommandLineApp("cp /bin/sleep " & sSleeper & "2; chmod +x " & sSleeper, True, False)
         Assert.True(File.Exists(sSleeper & "2"))
         Dim iId As Integer = Utilities.ExecuteCommandLineAppWithArguments(sSleeper, False, False, "30")
-        Assert.Equal("gscsleeper", Process.GetProcessById(iId).ProcessName)
-        Assert.True(Utilities.IsProcessRunning("gscsleeper"))
+        Assert.True(SpinWait.SpinUntil(Function() Utilities.IsProcessRunning("gscsleeper"), 10000))
+        Assert.Equal(iId, Process.GetProcessesByName("gscsleeper").Single().Id)
         Utilities.KillProcess("gscsleeper", True)
         Assert.True(SpinWait.SpinUntil(Function() Not Utilities.IsProcessRunning("gscsleeper"), 10000))
     End Sub
