@@ -30,9 +30,9 @@ Partial Public Class IOUtils
             bMatched = False
 
             ' EnumNetworkDrives lists drive letters and remote names alternately, so both are
-            ' tested. IndexOf > 0 means a match at the very start of sPath does not count.
+            ' tested.
             For i = 0 To oDrivesCollection.Count - 1
-                If sPath.IndexOf(oDrivesCollection.Item(i).ToString) > 0 Then
+                If sPath.IndexOf(oDrivesCollection.Item(i).ToString) >= 0 Then
                     bMatched = True
                 End If
             Next
@@ -473,10 +473,8 @@ Partial Public Class IOUtils
 
         Try
             oFileStream = New System.IO.FileStream(sFullPath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-            ' ReDim takes an upper bound, so the array holds Length + 1 bytes: a 10-byte file
-            ' gives 11 bytes with the last one zero. Files over Integer.MaxValue bytes make
-            ' CInt throw.
-            ReDim oReadContent(CInt(oFileStream.Length))
+            ' ReDim takes an upper bound. Files over Integer.MaxValue bytes make CInt throw.
+            ReDim oReadContent(CInt(oFileStream.Length) - 1)
             oFileStream.Read(oReadContent, 0, CInt(oFileStream.Length))
         Catch ex As Exception
             Throw ex

@@ -33,6 +33,7 @@ Public Class Sms
             wrRequest.Method = REQUEST_METHOD
             srStreamResponse = New StreamReader(wrRequest.GetResponse().GetResponseStream())
             sCadena = srStreamResponse.ReadToEnd()
+            srStreamResponse.Close()
 
             ' Any reply that does not begin with "OK" is treated as a failure.
             If sCadena.StartsWith(SUCCES_TOKEN) = False Then

@@ -130,12 +130,8 @@ Public Class XmlUtils
                 End If
 
                 ' Nothing compares equal to "" in VB, so a Nothing root name also falls back to
-                ' the table name and "Record".
-                If sRootNodeName = "" Then
-                    sNewRecordNode = "Record"
-                Else
-                    sNewRecordNode = ""
-                End If
+                ' the table name. This overload has no record name: records are "Record".
+                sNewRecordNode = "Record"
 
                 If bAttributes Then
                     GetXMLFromDataTable = sBuildXMLAttributes(oTabla, bSingleRecord, sTableNode, sNewRecordNode, _

@@ -58,7 +58,8 @@ Public Class IOUtilsTests
         Dim sScript As String = sFile("run.sh", "#!/bin/sh" & vbLf & "touch """ & m_sRoot & "/started""" & vbLf)
 
         IOUtils.CreateFile("hola mundo", sText)
-        Assert.StartsWith("hola mundo", IOUtils.readFileContentAsString(sText))
+        Assert.Equal(20, IOUtils.readFileContent(sText).Length)
+        Assert.Equal("hola mundo", IOUtils.readFileContentAsString(sText))
         Assert.True(IOUtils.FileContainsString(sFile("plain.txt", "one two"), "two"))
         Assert.False(IOUtils.FileContainsString(Path.Combine(m_sRoot, "plain.txt"), "three"))
         Assert.Equal("one two", IOUtils.sStringFromFile(Path.Combine(m_sRoot, "plain.txt")))
@@ -121,16 +122,20 @@ Public Class IOUtilsTests
     Public Sub HashesTakeThePrefixOrTheWholeFile()
         Dim sFirst As String = sFile("first.bin", New String("a"c, 2048) & "one")
         Dim sSecond As String = sFile("second.bin", New String("a"c, 2048) & "two")
+        Dim sShort As String = Path.Combine(m_sRoot, "short.txt")
         Dim oSHA1 As String = BitConverter.ToString(SHA1.Create().ComputeHash(File.ReadAllBytes(sFirst))).Replace("-", "")
+        ' The decimal values of the SHA1 of the text "hola" as UTF-16, which CreateFile writes
+        Dim sOwnText As String = String.Concat(SHA1.Create().ComputeHash(Text.Encoding.Unicode.GetBytes("hola")).Select(Function(b) b.ToString()))
+        IOUtils.CreateFile("hola", sShort)
 
         Assert.Equal(IOUtils.sHashFromFile(sFirst), IOUtils.sHashFromFile(sSecond))
         Assert.Equal(IOUtils.sHashFromFile(sFirst), IOUtils.sHashFromFile(New FileInfo(sFirst)))
-        Assert.NotEqual(IOUtils.sHashFromFile(sFirst), IOUtils.sHashFromFile(sFile("short.bin", "a")))
+        Assert.Equal(sOwnText, IOUtils.sHashFromFile(sShort))
         Assert.Equal(oSHA1, IOUtils.sSHA1HashFromFile(sFirst))
         Assert.NotEqual(oSHA1, IOUtils.sSHA1HashFromFile(sSecond))
 
-        Dim oTable As DataTable = IOUtils.dTableHashesFiles(New ArrayList From {New FileInfo(sFirst), New FileInfo(sSecond)})
-        Assert.Equal({sFirst, IOUtils.sHashFromFile(sFirst)}, oTable.Rows(0).ItemArray)
+        Dim oTable As DataTable = IOUtils.dTableHashesFiles(New ArrayList From {New FileInfo(sShort), New FileInfo(sSecond)})
+        Assert.Equal({sShort, sOwnText}, oTable.Rows(0).ItemArray)
         Assert.Equal(2, oTable.Rows.Count)
     End Sub
 
@@ -140,6 +145,7 @@ Public Class IOUtilsTests
         Directory.CreateDirectory(sMountPoint)
         Process.Start("mount", "-t tmpfs //generic-test/share " & sMountPoint).WaitForExit()
         Try
+            Assert.True(IOUtils.bDetectIfPathBelongsToNetWorkDrive(sMountPoint & "/docs/a.txt"))
             Assert.True(IOUtils.bDetectIfPathBelongsToNetWorkDrive("smb:" & "//generic-test/share/a.txt"))
             Assert.False(IOUtils.bDetectIfPathBelongsToNetWorkDrive("smb://other-host/share/a.txt"))
         Finally

@@ -18,7 +18,7 @@ Public Class RemoteFileTests
         Assert.False(oClient.SendFile(sRoot & "\data.bin"))
         Assert.True(oClient.RemoteFileExists("data.bin"))
         Assert.False(oClient.RemoteFileExists("other.bin"))
-        oClient.ReceiveFile(sRoot & "\back\data.bin", sRoot & "\server\data.bin")
+        Assert.True(oClient.ReceiveFile(sRoot & "\back\data.bin", sRoot & "\server\data.bin"))
         Assert.Equal(oBytes, File.ReadAllBytes(sRoot & "\back\data.bin"))
     End Sub
 End Class

@@ -22,6 +22,9 @@ Public Class SmsTests
     Public Sub SendReachesTheProviderWithCleanTextAndDigest()
         Dim sDigest As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("600111222Día: ¿5?secret"))).Replace("-", "").ToLower()
 
+        ' Three in a row to the same provider: each Send must give its connection back
+        oSms("uno").Send()
+        oSms("dos").Send()
         oSms("Día: ¿5?").Send()
 
         Dim sLines() As String = File.ReadAllLines(Environment.GetEnvironmentVariable("GENERIC_SMS_LOG"))

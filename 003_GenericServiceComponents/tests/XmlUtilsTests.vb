@@ -45,6 +45,7 @@ Public Class XmlUtilsTests
         Dim oEmpty As DataTable = oTable().Clone()
 
         Assert.Equal("<List><Id>1</Id><Name></Name></List>", XmlUtils.GetXMLFromDataTable(oItems, False, True, "List"))
+        Assert.Equal("<List><Record><Id>1</Id><Name></Name></Record></List>", XmlUtils.GetXMLFromDataTable(oItems, False, False, "List"))
         Assert.Equal("<List><Row Id=""1"" Name="""" /></List>", XmlUtils.GetXMLFromDataTable(oItems, True, False, "List", "Row"))
         Assert.Equal("<?xml version=""1.0"" encoding=""utf-8""?><List><Row><Id>1</Id><Name>&lt;NULL&gt;</Name></Row></List>",
                      XmlUtils.GetXMLFromDataTable(oItems, False, False, "List", "Row", XmlUtils.XMLCharEncoding.UTF8, True))

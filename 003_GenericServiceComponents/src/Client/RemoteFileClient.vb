@@ -116,6 +116,7 @@ Namespace Client
                 oStream = New StreamWriter(sFullPathToWrite)
                 oWriter = New BinaryWriter(oStream.BaseStream)
                 oWriter.Write(oBuffer)
+                bRes = True
             Catch oEx As Exception
                 Throw oEx
             Finally
