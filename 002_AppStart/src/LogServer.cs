@@ -46,7 +46,7 @@ namespace Generic.Log.Server
             try
             {
                 string sEventLogLine;
-                string sAssemblySource = AppDomain.CurrentDomain.FriendlyName;
+                string sAssemblySource = Assembly.GetCallingAssembly().GetName().Name;
 
                 sEventLogLine = GetLogLineHeader() +
                                 sEventDescription + '\t' + 
@@ -83,7 +83,8 @@ namespace Generic.Log.Server
                     sMethod   = oMethod.Name;
                 }
 
-                SaveErrorLine(oException.Message, sAssembly, sClass, sMethod,
+                SaveErrorLine(Assembly.GetCallingAssembly().GetName().Name,
+                              oException.Message, sAssembly, sClass, sMethod,
                               oFrame == null ? "" : oFrame.GetFileLineNumber().ToString(),
                               string.Join(",", sExtraData));
             }
@@ -96,10 +97,10 @@ namespace Generic.Log.Server
         /// </summary>
         public static void SaveErrorInLogFile(string sErrorDescription)
         {
-            SaveErrorLine(sErrorDescription, "", "", "", "", "");
+            SaveErrorLine(Assembly.GetCallingAssembly().GetName().Name, sErrorDescription, "", "", "", "", "");
         }
 
-        private static void SaveErrorLine(string sDescription, string sAssembly, string sClass,
+        private static void SaveErrorLine(string sAssemblySource, string sDescription, string sAssembly, string sClass,
                                           string sMethod, string sLine, string sStatement)
         {
             try
@@ -108,7 +109,7 @@ namespace Generic.Log.Server
                                        sDescription + '\t' + sAssembly + '\t' + sClass + '\t' +
                                        sMethod + '\t' + sLine + '\t' + sStatement;
 
-                SaveDataInFile(AppDomain.CurrentDomain.FriendlyName, sErrorLogLine, FileType.ErrorFile);
+                SaveDataInFile(sAssemblySource, sErrorLogLine, FileType.ErrorFile);
             }
             catch (Exception) {
             }
@@ -224,6 +225,7 @@ namespace Generic.Log.Server
             }
             finally
             {
+                if (oStreamWriter != null) oStreamWriter.Close();
                 oStreamWriter = null;
             }
         }
@@ -251,7 +253,7 @@ namespace Generic.Log.Server
 
             try
             {
-                if (AppDomain.CurrentDomain.FriendlyName.IndexOf("w3svc") > -1)
+                if (AppDomain.CurrentDomain.FriendlyName.IndexOf("w3svc", StringComparison.OrdinalIgnoreCase) > -1)
                     sLogFileName = sLogFileNameForWebApps;
                 else
                     sLogFileName = AppDomain.CurrentDomain.FriendlyName;
@@ -287,7 +289,7 @@ namespace Generic.Log.Server
 
                         if (byteFileNameNumber > 3)
                         {
-                            bKeepTrying = false;
+                            throw;
                         }
                         else
                         {
@@ -302,10 +304,12 @@ namespace Generic.Log.Server
                     //  Is the current log file greater than maximal length
                     if (oStreamWriter.BaseStream.Length > MAX_LENGTH)
                     {
-                        bExistsLogFile = false;
-
                         oStreamWriter.Close();
                         oStreamWriter = GetEmptyStreamWriter(sLogFileNameComplet);
+
+                        // Where the file could not be kept aside, the lines go on at its end
+                        bExistsLogFile = oStreamWriter == null;
+                        if (bExistsLogFile) oStreamWriter = new StreamWriter(sLogFileNameComplet, true);
                     }
                 }
             }

@@ -52,6 +52,28 @@ public class LogServerTests
         Assert.EndsWith("after\t", sEvents[1]);
     }
 
+    /// <summary>
+    /// A web application's domain, whose name holds the site marker and slashes, logs under the calling assembly's name
+    /// </summary>
+    [Fact]
+    public void WebDomainLogsUnderTheCallingAssemblyName()
+    {
+        string sLogFolder = Path.GetDirectoryName(LogFile(""));
+        AppDomain oDomain = AppDomain.CreateDomain("/LM/W3SVC/1/ROOT/site-1-1", null, AppDomain.CurrentDomain.SetupInformation);
+
+        oDomain.DoCallBack(SaveWebEventAndError);
+        AppDomain.Unload(oDomain);
+
+        Assert.EndsWith("web event\t", File.ReadAllLines(Path.Combine(sLogFolder, "Events_Generic.Log.Tests.TSV")).Last());
+        Assert.Contains("\tweb error\t", File.ReadAllLines(Path.Combine(sLogFolder, "Generic.Log.Tests.TSV")).Last());
+    }
+
+    private static void SaveWebEventAndError()
+    {
+        LogServer.SaveEventInLogFile("web event");
+        LogServer.SaveErrorInLogFile("web error");
+    }
+
     [Fact]
     public void RemoteEventEndsInTheEventFile()
     {
