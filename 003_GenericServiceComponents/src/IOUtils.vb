@@ -324,9 +324,9 @@ Partial Public Class IOUtils
         Try
             iLastPointIndex = sFile.LastIndexOf(".")
 
-            ' With no dot, or only a leading one, the result is "" rather than the whole name.
+            ' With no dot, or only a leading one, there is no extension and the whole name is returned.
             If iLastPointIndex <= 0 Then
-                Return ""
+                Return sFile
             Else
                 Return sFile.Substring(0, iLastPointIndex)
             End If
@@ -427,8 +427,8 @@ Partial Public Class IOUtils
 
         Try
             ' Uniqueness rests only on Date.Now.Ticks; nothing on disk is checked.
-            ' "report.pdf" in "C:\out" gives "C:\out\report" + ticks + ".pdf", while "readme"
-            ' gives "C:\out\" + ticks, since its name part is "".
+            ' "report.pdf" in "C:\out" gives "C:\out\report" + ticks + ".pdf", and "readme"
+            ' gives "C:\out\readme" + ticks.
             sResult = sFilePath & "\" & IOUtils.GetFileNameWithoutExtension(sFileName) & CStr(Date.Now.Ticks) & IOUtils.GetFileExtension(sFileName)
             Return sResult
 
@@ -526,26 +526,21 @@ Partial Public Class IOUtils
 
             If System.IO.Directory.Exists(sPathInicialDir) Then
                 Dim folder As New System.IO.DirectoryInfo(sPathInicialDir) ' Nuestra carpeta de inicio
-                ' Only subfolders are scanned; files lying directly in sPathInicialDir are
-                ' never checked or added.
                 dirs = folder.GetDirectories()
+                files = folder.GetFiles(sFileName) ' Busco en la raiz de la carpeta
+
+                For Each ofiles In files ' Recorro todos los posibles archivos
+                    ' The name match ignores case, the size may differ by one byte, so 333701
+                    ' matches files of 333700 to 333702 bytes, and the date is compared to the second.
+                    If ofiles.Name.ToLower = sFileName.ToLower And Math.Abs(ofiles.Length - iFileWeight) <= 1 And Utilities.CompareDatesInSeconds(ofiles.LastWriteTime, DataFileModification) = 0 Then 'Si el Archivo existe, entonces....
+                        arrayfiles.Add(ofiles)
+                    End If
+                Next
 
                 For Each folders In dirs ' Recorro éste array
-                    files = folders.GetFiles(sFileName) ' Busco en la raiz de la subcapeta
-
-                    For Each ofiles In files ' Recorro todos los posibles archivos
-                        ' The name match ignores case and the size may differ by one byte, so
-                        ' 333701 matches files of 333700 to 333702 bytes.
-                        If ofiles.Name.ToLower = sFileName.ToLower And Math.Abs(ofiles.Length - iFileWeight) <= 1 Then 'Si el Archivo existe, entonces....
-                            arrayfiles.Add(ofiles)
-                        End If
-                    Next
-
-                    If folders.GetDirectories.Length > 0 Then
-                        ' The recursive result is ignored. Matches collect in the shared
-                        ' arrayfiles list, and the count after the loop decides the answer.
-                        bFileExistsInDir(folders.FullName, sFileName, iFileWeight, DataFileModification, arrayfiles) ' Entro de forma Recursiva hasta el último directorio
-                    End If
+                    ' The recursive result is ignored. Matches collect in the shared
+                    ' arrayfiles list, and the count after the loop decides the answer.
+                    bFileExistsInDir(folders.FullName, sFileName, iFileWeight, DataFileModification, arrayfiles) ' Entro de forma Recursiva hasta el último directorio
                 Next
 
                 ' A caller-supplied list that already holds items makes this True even with no
@@ -579,19 +574,15 @@ Partial Public Class IOUtils
             If System.IO.Directory.Exists(sPathInicialDir) Then
                 Dim folder As New System.IO.DirectoryInfo(sPathInicialDir) ' Nuestra capeta de inicio
                 dirs = folder.GetDirectories()
+                ' Every file of the start folder and of its subfolders, at any depth, is collected.
+                files = folder.GetFiles() ' Busco en la raiz de la carpeta
+
+                For Each ofiles In files ' Recorro todos los posibles archivos
+                    arrayfiles.Add(ofiles)
+                Next
 
                 For Each folders In dirs ' Recorro éste array
-                    ' Every file of every subfolder, at any depth, is collected; files in the
-                    ' start folder itself are not.
-                    files = folders.GetFiles() ' Busco en la raiz de la subcapeta
-
-                    For Each ofiles In files ' Recorro todos los posibles archivos
-                        arrayfiles.Add(ofiles)
-                    Next
-
-                    If folders.GetDirectories.Length > 0 Then
-                        bFileExistsInDir(folders.FullName, arrayfiles) ' Entro de forma Recursiva hasta el último directorio
-                    End If
+                    bFileExistsInDir(folders.FullName, arrayfiles) ' Entro de forma Recursiva hasta el último directorio
                 Next
 
             End If
@@ -826,9 +817,7 @@ Partial Public Class IOUtils
         Dim oReader As StreamReader
         Dim sResult As String
         Try
-            ' A FileStream opened with only a mode asks for read and write access, so a
-            ' read-only file, or one without write permission, fails to open.
-            oFile = New FileStream(sPathFile, FileMode.Open)
+            oFile = New FileStream(sPathFile, FileMode.Open, FileAccess.Read)
             oReader = New StreamReader(oFile)
             ' Default UTF-8 decoding with byte order mark detection, unlike
             ' readFileContentAsString.

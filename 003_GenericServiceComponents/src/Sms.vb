@@ -56,16 +56,15 @@ Public Class Sms
         Try
             um5Data = MD5.Create()
             ScodificacionAscii = New ASCIIEncoding()
+            ' This runs before the digest, so the digest is taken over the cleaned text that
+            ' gets sent. It also overwrites the public Message field.
+            RemoveSpecialCharactersFromMessage()
+
             ' The digest covers the phone, the message and the password, in that order. The
             ' password itself never appears in the URL. ASCII encoding turns any non-ASCII
             ' character into "?" before hashing.
             sDigest = TargetPhoneNumber & Message & Password
             sDigest = sExaToString(um5Data.ComputeHash(ScodificacionAscii.GetBytes(sDigest)))
-
-            ' This runs after the digest, so the digest is taken over the message as given,
-            ' while the cleaned text is what gets sent. It also overwrites the public Message
-            ' field, so a second Send hashes the cleaned text.
-            RemoveSpecialCharactersFromMessage()
 
             ' This is only the initial capacity; the builder grows for longer URLs.
             sURL = New StringBuilder(2000)

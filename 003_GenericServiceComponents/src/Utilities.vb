@@ -327,6 +327,7 @@ Public Class Utilities
             If bSincronous Then
                 oProc.WaitForExit()
             End If
+            oProc.Dispose()
         Catch ex As Exception
             Throw ex
         End Try
@@ -358,6 +359,7 @@ Public Class Utilities
             If bSincronous Then
                 oProc.WaitForExit()
             End If
+            oProc.Dispose()
         Catch ex As Exception
             Throw ex
         End Try
@@ -446,8 +448,9 @@ Public Class Utilities
         Dim iContElem As Integer
 
         Try
-            ' Se recorren dos vectores de bytes y se compara elemento por elemento. Si dos
-            ' elementos correspondientes son distintos se devuelve false.
+            ' Se recorren dos vectores de bytes y se compara elemento por elemento. Si tienen
+            ' distinta longitud o dos elementos correspondientes son distintos se devuelve false.
+            If FirstByte.Length <> SecondByte.Length Then Return False
             bCompareVectorOfBytes = True
 
             For iContElem = 0 To FirstByte.Length - 1
@@ -539,12 +542,12 @@ Public Class Utilities
 			MultFactor = CType(10 ^ (iDecimalDigits + 1), Integer)
 
 			iAuxNumber = dNumber * MultFactor
-			iAuxNumber = System.Math.Floor(iAuxNumber)
+			iAuxNumber = System.Math.Truncate(iAuxNumber)
 			iAuxNumber = System.Math.Round(iAuxNumber)
 
 			sAuxString = CType(iAuxNumber, String)
 			If sAuxString.EndsWith("5") Then
-				iAuxNumber = iAuxNumber + 1
+				iAuxNumber = iAuxNumber + System.Math.Sign(iAuxNumber)
 				iAuxNumber /= MultFactor
 				iAuxNumber = System.Math.Round(iAuxNumber, iDecimalDigits)
 
@@ -750,7 +753,7 @@ Public Class Utilities
 
 		Try
 			' Créate the value to hash
-			byteValueToHash = System.Text.Encoding.ASCII.GetBytes(sEntrada)
+			byteValueToHash = System.Text.Encoding.UTF8.GetBytes(sEntrada)
 			' Create a new instance of the SHA512 object.
 			myRijndaelManaged = New System.Security.Cryptography.SHA512Managed()
 
@@ -767,7 +770,7 @@ Public Class Utilities
 		Finally
 			' Frees resources
 			byteValueToHash = Nothing
-			myRijndaelManaged.Clear()
+			If myRijndaelManaged IsNot Nothing Then myRijndaelManaged.Clear()
 			myRijndaelManaged = Nothing
 		End Try
 	End Function
@@ -964,7 +967,7 @@ Public Class Utilities
         Try
             If iNumeroCaracteres > 0 Then
 
-                Dim ObjetoRand As New Random(Now.Day + Now.Hour + Now.Minute + Now.Second + Now.Millisecond)
+                Dim ObjetoRand As New Random(Guid.NewGuid().GetHashCode())
                 For iContador = 0 To iNumeroCaracteres - 1
                     'Con el metodo rnd.Next obtenemos un numero, de los del rango que le especifiquemos
                     cadena = cadena & Chr(ObjetoRand.Next(97, 123))
@@ -1002,6 +1005,8 @@ Public Class Utilities
             Return sRutaArchivo
         Catch ex As Exception
             Throw ex
+        Finally
+            If oFile IsNot Nothing Then oFile.Close()
         End Try
     End Function
 
@@ -1080,10 +1085,13 @@ Public Class Utilities
 
         If File.Exists(sRutaArchivo) Then
             oFile = New FileStream(sRutaArchivo, FileMode.Open, FileAccess.Read)
-            ReDim oBytes(CType(oFile.Length - 1, Integer))
+            Try
+                ReDim oBytes(CType(oFile.Length - 1, Integer))
 
-            oFile.Read(oBytes, 0, CType(oFile.Length, Integer))
-            oFile.Close()
+                oFile.Read(oBytes, 0, CType(oFile.Length, Integer))
+            Finally
+                oFile.Close()
+            End Try
             Return oBytes
         Else
             Return Nothing

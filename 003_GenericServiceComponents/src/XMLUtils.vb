@@ -18,14 +18,14 @@ Public Class XmlUtils
     Inherits AppSettingsReader
     ''' <summary>
     ''' Set by every loadConfigDoc call and used as the save path afterwards, so a save always goes
-    ''' to the file loaded last, by any caller.
+    ''' to the file loaded last by the same thread.
     ''' </summary>
-    Private Shared docName As String = String.Empty
+    <ThreadStatic> Private Shared docName As String
     ''' <summary>
-    ''' Holds the section node found by the most recent config call. It is class-level and shared by
-    ''' every caller.
+    ''' Holds the section node found by the most recent config call. It is class-level, one for
+    ''' each thread.
     ''' </summary>
-    Private Shared node As XmlNode = Nothing
+    <ThreadStatic> Private Shared node As XmlNode
     Private Shared _configType As Integer
 
     ' Defines the available values for the character set of the XML-Encoding attribute
@@ -689,15 +689,14 @@ Public Class XmlUtils
             ' applying the rules at code run time is much friendlier than using
             ' the traditional hard wired inline at edit time.
             If xslargs Is Nothing Then
-                ' ChildNodes(0) is the first child of the document. That is the root element only
-                ' when no declaration, comment or processing instruction comes before it. The file
-                ' overload below uses DocumentElement instead.
-                xsltTransform.Transform(DirectCast(xdoc.ChildNodes(0), XPath.IXPathNavigable), Nothing, _
+                ' The transform starts at the root element, as in the file overload below, whatever
+                ' declaration, comment or processing instruction comes before it.
+                xsltTransform.Transform(xdoc.DocumentElement, Nothing, _
                                 wtr, Nothing)
             Else
                 ' The last argument is the XmlResolver. Passing Nothing means document() calls in
                 ' the stylesheet are not resolved during the transform.
-                xsltTransform.Transform(DirectCast(xdoc.ChildNodes(0), XPath.IXPathNavigable), xslargs, _
+                xsltTransform.Transform(xdoc.DocumentElement, xslargs, _
                   wtr, Nothing)
             End If
             ' Flush moves the writer's buffered output into the memory stream before the stream is
@@ -765,7 +764,7 @@ Public Class XmlUtils
         Finally
             xdoc = Nothing
             xsltTransform = Nothing
-
+            If wtr IsNot Nothing Then wtr.Close()
             wtr = Nothing
         End Try
     End Sub
@@ -1254,7 +1253,7 @@ Public Class XmlUtils
             strmElem = New MemoryStream()
             wtr = New XmlTextWriter(strmElem, Nothing)
 
-            xsltTransform.Transform(DirectCast(xdoc.ChildNodes(0), XPath.IXPathNavigable), Nothing, _
+            xsltTransform.Transform(xdoc.DocumentElement, Nothing, _
                             wtr, Nothing)
             wtr.Flush()
 
@@ -1579,11 +1578,11 @@ Public Class XmlUtils
                 ' if it exists, modify it
                 elem.SetAttribute("ConnectionString", value)
             Else
-                ' if not, create a new 'add' element and append it to
+                ' if not, create a new 'Database' element and append it to
                 ' the 'Databases' node
-                elem = xmlDoc.CreateElement("add")
-                elem.SetAttribute("key", key)
-                elem.SetAttribute("value", value)
+                elem = xmlDoc.CreateElement("Database")
+                elem.SetAttribute("Name", key)
+                elem.SetAttribute("ConnectionString", value)
                 node.AppendChild(elem)
             End If
             ' save the file

@@ -336,6 +336,7 @@ Public Class ZipManager
             If System.IO.Directory.Exists(sFolderPath) Then 'If you don't use querying this , when folder path no exists program was blocking.
                 If m_bFileOpen Then
                     m_oZip.Close()
+                    m_bFileOpen = False
                 End If
                 ' The archive is created, filled recursively and closed in one call. The folder is
                 ' read from disk at this point.
@@ -348,6 +349,7 @@ Public Class ZipManager
                 Throw New BusinessException("", "The path " & sFolderPath & " does not exist.")
             End If
         Catch ex As Exception
+            If Not m_bFileOpen Then m_oZip.Close()
             Throw ex
         End Try
     End Sub
@@ -436,8 +438,8 @@ Public Class ZipManager
                 m_oZip.Close()
                 m_bFileOpen = False
             End If
-            ' The archive is opened here without setting the open flag, and the final Close leaves
-            ' the manager closed.
+            ' The archive is opened here without setting the open flag, and the final Close, or the
+            ' one on an error, leaves the manager closed.
             m_oZip.Open(sZipFile)
             For iCounter = 0 To m_oZip.Entries.Count - 1
                 If bBuildTree Then
@@ -454,6 +456,7 @@ Public Class ZipManager
             Next
             m_oZip.Close()
         Catch ex As Exception
+            m_oZip.Close()
             Throw ex
         End Try
     End Sub

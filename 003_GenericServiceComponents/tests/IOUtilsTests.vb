@@ -45,7 +45,7 @@ Public Class IOUtilsTests
     Public Sub PathRulesForSeparatorsAndDots()
         Assert.Equal({"c", "y", "b/c", "plain"},
                      {IOUtils.GetLastFolder("a/b/c/"), IOUtils.GetLastFolder("C:\x\y\"), IOUtils.GetLastFolder("a\b/c"), IOUtils.GetLastFolder("plain")})
-        Assert.Equal({"", "", "", ""},
+        Assert.Equal({"", "", "readme", ".config"},
                      {IOUtils.GetFileExtension("readme"), IOUtils.GetFileExtension(".config"),
                       IOUtils.GetFileNameWithoutExtension("readme"), IOUtils.GetFileNameWithoutExtension(".config")})
         Assert.True(IOUtils.bDetectIfPathBelongsToLogicalDrive(m_sRoot))
@@ -63,6 +63,8 @@ Public Class IOUtilsTests
         Assert.True(IOUtils.FileContainsString(sFile("plain.txt", "one two"), "two"))
         Assert.False(IOUtils.FileContainsString(Path.Combine(m_sRoot, "plain.txt"), "three"))
         Assert.Equal("one two", IOUtils.sStringFromFile(Path.Combine(m_sRoot, "plain.txt")))
+        ' A file that may be read but not written
+        Assert.Equal(File.ReadAllText("/proc/sys/kernel/ostype"), IOUtils.sStringFromFile("/proc/sys/kernel/ostype"))
         Assert.Equal(20L, IOUtils.GetSize(sText))
         Assert.True(IOUtils.GetFileExists(sText))
         Assert.Equal(File.GetLastWriteTime(sText), IOUtils.GetLastModifyDateTime(sText))
@@ -103,19 +105,19 @@ Public Class IOUtilsTests
     End Sub
 
     <Fact>
-    Public Sub FileExistsInDirSearchesSubfoldersOnlyWithinOneByte()
-        sFile("top.txt", "12345")
-        sFile("one/two/found.txt", "12345")
+    Public Sub FileExistsInDirSearchesTheWholeTreeWithinOneByte()
+        Dim dWritten As DateTime = File.GetLastWriteTime(sFile("top.txt", "12345"))
+        File.SetLastWriteTime(sFile("one/two/found.txt", "12345"), dWritten)
         Dim oFound As ArrayList = Nothing
 
-        Assert.True(IOUtils.bFileExistsInDir(m_sRoot, "found.txt", 6, Now, oFound))
+        Assert.True(IOUtils.bFileExistsInDir(m_sRoot, "found.txt", 6, dWritten, oFound))
         Assert.Equal(Path.Combine(m_sRoot, "one", "two", "found.txt"), CType(oFound(0), FileInfo).FullName)
-        Assert.False(IOUtils.bFileExistsInDir(m_sRoot, "found.txt", 7, Now))
-        Assert.False(IOUtils.bFileExistsInDir(m_sRoot, "top.txt", 5, Now))
+        Assert.False(IOUtils.bFileExistsInDir(m_sRoot, "found.txt", 7, dWritten))
+        Assert.True(IOUtils.bFileExistsInDir(m_sRoot, "top.txt", 5, dWritten))
         oFound = Nothing
         Assert.True(IOUtils.bFileExistsInDir(m_sRoot, oFound))
-        Assert.Equal(1, oFound.Count)
-        Assert.False(IOUtils.bFileExistsInDir(Path.Combine(m_sRoot, "one", "two")))
+        Assert.Equal(2, oFound.Count)
+        Assert.True(IOUtils.bFileExistsInDir(Path.Combine(m_sRoot, "one", "two")))
     End Sub
 
     <Fact>

@@ -20,7 +20,7 @@ Public Class SmsTests
 
     <Fact>
     Public Sub SendReachesTheProviderWithCleanTextAndDigest()
-        Dim sDigest As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("600111222Día: ¿5?secret"))).Replace("-", "").ToLower()
+        Dim sDigest As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("600111222Dia   5 secret"))).Replace("-", "").ToLower()
 
         ' Three in a row to the same provider: each Send must give its connection back
         oSms("uno").Send()

@@ -66,11 +66,13 @@ Public Class UtilitiesTests
 
         Assert.True(Utilities.bCompareVectorOfBytes({1, 2, 3}, {1, 2, 3}))
         Assert.False(Utilities.bCompareVectorOfBytes({1, 2, 3}, {1, 9, 3}))
+        Assert.False(Utilities.bCompareVectorOfBytes({1, 2}, {1, 2, 3}))
         Assert.Equal({"key", "value=x"}, Utilities.SplitByString("key==value=x", "=="))
         Assert.Equal({"plain"}, Utilities.SplitByString("plain", "=="))
         Assert.Equal({-1, 0, 1}, {Utilities.CompareDatesInSeconds(#1/1/2020 10:00:00#, #1/1/2020 10:00:01#),
                                   Utilities.CompareDatesInSeconds(#1/1/2020#, #1/1/2020#), Utilities.CompareDatesInSeconds(#1/1/2021#, #2/1/2020#)})
         Assert.Equal(BitConverter.ToString(SHA512.Create().ComputeHash(System.Text.Encoding.ASCII.GetBytes("clave"))).Replace("-", ""), Utilities.GeneraHash("clave"))
+        Assert.NotEqual(Utilities.GeneraHash("año"), Utilities.GeneraHash("aéo"))
         Assert.Equal(Color.FromArgb(255, 0, 10), Utilities.ColorStringToRGB("300,-5,10"))
         Assert.Equal("1,2,3", Utilities.RGBToColorString(Color.FromArgb(1, 2, 3)))
         Assert.Equal(Color.FromArgb(255, 20, 110), Utilities.SumaColor(Color.FromArgb(250, 10, 100), 10))
@@ -84,8 +86,9 @@ Public Class UtilitiesTests
     End Sub
 
     <Fact>
-    Public Sub RoundTakesHalvesUpAndRefusesWhatTheFormatCannotHold()
+    Public Sub RoundTakesHalvesAwayFromZeroAndRefusesWhatTheFormatCannotHold()
         Assert.Equal({3.0, 0.13, 0.12}, {Utilities.Round(2.5, 0), Utilities.Round(0.125, 2), Utilities.Round(0.124, 2)})
+        Assert.Equal({-3.0, -0.13, -0.12}, {Utilities.Round(-2.5, 0), Utilities.Round(-0.125, 2), Utilities.Round(-0.1249, 2)})
         Assert.Equal("0.13", Utilities.Round(0.125, 2, "0.00"))
         Assert.Throws(Of Exception)(Sub() Utilities.Round(Double.PositiveInfinity, 2, "0.00"))
     End Sub

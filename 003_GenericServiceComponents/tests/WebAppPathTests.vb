@@ -27,6 +27,9 @@ Public Class WebAppPathTests
 
         Assert.Equal({sSite & "/", "/site/", sSite & "/a.path", "/site/a.path", sSite & "/", "/site/", "a.path", "DOMAIN\user", "user", "DOMAIN"},
                      sAnswer.Split(ControlChars.Lf))
+        ' The same site at the root of the server
+        oHost = CType(ApplicationHost.CreateApplicationHost(GetType(WebHost), "/", sSite), WebHost)
+        Assert.Equal("/", oHost.sRequest("a.path").Split(ControlChars.Lf)(1))
     End Sub
 End Class
 

@@ -58,7 +58,7 @@ Public Class XmlUtilsTests
     Public Sub XmlIsValidatedAndTransformed()
         Dim sXsd As String = sWrite("item.xsd", XSD)
         Dim sValid As String = sWrite("valid.xml", "<item xmlns=""http://tempuri.org/XmlUtilsTests.xsd""><n>5</n></item>")
-        Dim sXml As String = sWrite("item.xml", "<item><n>5</n></item>")
+        Dim sXml As String = sWrite("item.xml", "<?xml version=""1.0""?><item><n>5</n></item>")
         Dim oArguments As New XsltArgumentList
         oArguments.AddParam("p", "", "given")
 
@@ -67,7 +67,7 @@ Public Class XmlUtilsTests
         Assert.True(XmlUtils.ValidateXML(sValid, "XmlUtilsTests.xsd"))
         Assert.True(XmlUtils.ValidateXML(sValid, sXsd, "http://tempuri.org/XmlUtilsTests.xsd"))
         Assert.Throws(Of Schema.XmlSchemaException)(Function() XmlUtils.ValidateXML(sWrite("bad.xml", "<item xmlns=""http://tempuri.org/XmlUtilsTests.xsd""><n>five</n></item>"), sXsd, "http://tempuri.org/XmlUtilsTests.xsd"))
-        Assert.EndsWith("<out n=""5"" p=""none"" />", XmlUtils.XSLTransformation("<item><n>5</n></item>", False, XSL, False))
+        Assert.EndsWith("<out n=""5"" p=""none"" />", XmlUtils.XSLTransformation("<?xml version=""1.0""?><item><n>5</n></item>", False, XSL, False))
         Assert.EndsWith("<out n=""5"" p=""given"" />", XmlUtils.XSLTransformation(sXml, True, sWrite("item.xsl", XSL), True, oArguments))
         Assert.EndsWith("<out n=""5"" p=""none"" />", XmlUtils.XSLFOTransformation(sXml, True, XSL, False))
         XmlUtils.XSLTransformation(sXml, True, XSL, False, Path.Combine(m_sRoot, "out.xml"))
@@ -106,15 +106,15 @@ Public Class XmlUtilsTests
                                        "<configuration><appSettings><add key=""a"" value=""1"" /><add key=""b"" value=""2"" /></appSettings>" &
                                        "<Databases><Database Name=""main"" ConnectionString=""old"" /></Databases></configuration>")
 
-        Assert.Equal("True True True True False", String.Join(" ", {sEdit(m_sRoot, "SetValueAppSettings a 10"), sEdit(m_sRoot, "SetValueAppSettings c 3"),
-                                                                    sEdit(m_sRoot, "SetValueDatabase main new"), sEdit(m_sRoot, "removeElement b"),
+        Assert.Equal("True True True True True False", String.Join(" ", {sEdit(m_sRoot, "SetValueAppSettings a 10"), sEdit(m_sRoot, "SetValueAppSettings c 3"),
+                                                                    sEdit(m_sRoot, "SetValueDatabase main new"), sEdit(m_sRoot, "SetValueDatabase other x"), sEdit(m_sRoot, "removeElement b"),
                                                                     sEdit(m_sRoot, "removeElement none")}))
         XmlUtils.WriteSettingInFileXml(sConfig, "a", "11")
         XmlUtils.WriteSettingInFileXml(sConfig, "d", "4")
 
         Dim oConfig As XmlDocument = XmlUtils.LoadXML(sConfig, True)
         Assert.Equal({"a=11", "c=3", "d=4"}, oConfig.SelectNodes("//appSettings/add").Cast(Of XmlElement)().Select(Function(oAdd) oAdd.GetAttribute("key") & "=" & oAdd.GetAttribute("value")))
-        Assert.Equal("new", oConfig.SelectSingleNode("//Database").Attributes("ConnectionString").Value)
+        Assert.Equal({"main=new", "other=x"}, oConfig.SelectNodes("//Databases/Database").Cast(Of XmlElement)().Select(Function(oDb) oDb.GetAttribute("Name") & "=" & oDb.GetAttribute("ConnectionString")))
         File.WriteAllText(sConfig, "<configuration />")
         Assert.Contains("InvalidOperationException", sEdit(m_sRoot, "SetValueDatabase main new"))
     End Sub

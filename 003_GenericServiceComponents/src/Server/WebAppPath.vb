@@ -14,7 +14,7 @@ Public Class WebAppPath
     End Function
 
     Public Shared Function GetVirtualApplicationPath(ByRef oRequest As HttpRequest) As String
-        Return oRequest.ApplicationPath & "/"
+        Return oRequest.ApplicationPath.TrimEnd("/"c) & "/"
     End Function
 
     Public Shared Function GetPhysicalApplicationAndFolderPath(ByRef oRequest As HttpRequest) As String
