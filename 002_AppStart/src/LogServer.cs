@@ -117,7 +117,7 @@ namespace Generic.Log.Server
 
         #endregion
 
-        #region SAVE IN MACHINE EVENT LOF
+        #region SAVE IN MACHINE EVENT LOG
 
         /// <summary>
         /// Escribe en el registro de eventos de windows (Visor de eventos)
@@ -325,7 +325,7 @@ namespace Generic.Log.Server
         private static StreamWriter GetEmptyStreamWriter(string sLogFileName)
         {
             string sSufix;
-            bool bKeepTrying = false;
+            bool bCopyFailed = false;
             StreamWriter oStreamWriter = null;
 
             try
@@ -338,16 +338,16 @@ namespace Generic.Log.Server
                          sSufix + EXT_FILE;
 
                 File.Copy(sLogFileName, sSufix, true);
-                bKeepTrying = false;
+                bCopyFailed = false;
             }
             catch
             {
-                bKeepTrying = true;
+                bCopyFailed = true;
             }
 
             try
             { 
-                if (!bKeepTrying)
+                if (!bCopyFailed)
                 {
                     File.Delete(sLogFileName);
                     oStreamWriter = new StreamWriter(sLogFileName);

@@ -10,7 +10,7 @@ Public Class DynaPdf
     Private Const KEY_LICENCIA_DYNAPDF As String = "LicenciaDynaPdf"
 
     Private m_sInsertingSingFieldToolDirectory As String
-    Private m_sNameFieldSing As String
+    Private m_sNameFieldSign As String
 
     Private WithEvents m_oCPDF As ServiceComponents.CPDF
 
@@ -31,7 +31,7 @@ Public Class DynaPdf
                 m_oCPDF.SetLicenseKey(System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_LICENCIA_DYNAPDF))
             End If
             m_sInsertingSingFieldToolDirectory = IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig(KEY_INSERTING_SIGN_FIELD_TOOL_DIRECTORY)
-            m_sNameFieldSing = System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_NAME_FIELD_SIGN)
+            m_sNameFieldSign = System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_NAME_FIELD_SIGN)
         Catch oEx As Exception
             Throw oEx
         End Try
@@ -57,7 +57,7 @@ Public Class DynaPdf
             m_oCPDF.SetPageCoords(CPDF.TPageCoord.pcTopDown)
             m_oCPDF.ImportPDFFile(1, 1, 1)
             m_oCPDF.EditPage(1)
-            sNumberSing = m_oCPDF.CreateSigField(m_sNameFieldSing, -1, fY, fX, 4, 4)
+            sNumberSing = m_oCPDF.CreateSigField(m_sNameFieldSign, -1, fY, fX, 4, 4)
             m_oCPDF.SetFieldBorderWidth(CInt(sNumberSing), 0)
             m_oCPDF.SetFieldFlags(CInt(sNumberSing), CPDF.TFieldFlags.ffPrint, False)
             m_oCPDF.SetFieldFlags(CInt(sNumberSing), CPDF.TFieldFlags.ffNoView, False)
@@ -112,9 +112,9 @@ Public Class DynaPdf
         End Try
     End Sub
 
-    Private Sub FPDF_PDFError(ByVal Description As String,
-                              ByVal ErrType As Integer, ByRef DoBreak As Boolean) _
-                              Handles m_oCPDF.PDFError
+    Private Sub m_oCPDF_PDFError(ByVal Description As String,
+                                  ByVal ErrType As Integer, ByRef DoBreak As Boolean) _
+                                  Handles m_oCPDF.PDFError
         LogServer.SaveErrorInLogFile(Description)
         Dim oLogException As LogSavedException = New LogSavedException
         Throw oLogException

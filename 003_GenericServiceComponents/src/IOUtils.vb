@@ -15,16 +15,16 @@ Partial Public Class IOUtils
     ''' </summary>
     ''' <returns>True si detecta que la ruta dada pertenece a una red</returns>
     Public Shared Function bDetectIfPathBelongsToNetWorkDrive(ByVal sPath As String) As Boolean
-        Dim oDir As Object
+        Dim oNetwork As Object
         Dim oDrivesCollection As Object
         Dim bMatched As Boolean
         Dim i As Integer
 
         ' Create the WScript.Network object
-        oDir = CreateObject("WScript.Network")
+        oNetwork = CreateObject("WScript.Network")
 
         ' create Drives collection 
-        oDrivesCollection = oDir.EnumNetworkDrives
+        oDrivesCollection = oNetwork.EnumNetworkDrives
 
         Try
             bMatched = False
@@ -40,8 +40,8 @@ Partial Public Class IOUtils
         Catch ex As Exception
             Throw ex
         Finally
-            If Not oDir Is Nothing Then
-                oDir = Nothing
+            If Not oNetwork Is Nothing Then
+                oNetwork = Nothing
             End If
         End Try
     End Function
@@ -383,15 +383,15 @@ Partial Public Class IOUtils
     ''' <param name="sFilePath">Ruta absoluta del archivo</param>
     Public Shared Function GetSize(ByVal sFilePath As String) As Long
         Dim fs As FileStream
-        Dim oSize As Long
+        Dim lSize As Long
 
         Try
             ' Opening the file to read its length makes this throw for a file another process
             ' holds exclusively.
             fs = File.OpenRead(sFilePath)
-            oSize = fs.Length
+            lSize = fs.Length
             fs.Close()
-            Return oSize
+            Return lSize
 
         Catch ex As Exception
             Throw ex
@@ -693,7 +693,7 @@ Partial Public Class IOUtils
     ''' <param name="oFile">FileSystemInfo</param>
     ''' <returns>Hash formateado como cadena de los valores decimales de sus bytes</returns>
     Public Shared Function sHashFromFile(ByVal oFile As IO.FileSystemInfo) As String
-        Dim oHasher As System.Text.UnicodeEncoding
+        Dim oEncoding As System.Text.UnicodeEncoding
         Dim sHash As String
         Dim sStringAHashear As String
         Dim oHashedBytes() As Byte
@@ -702,7 +702,7 @@ Partial Public Class IOUtils
         Dim iIterator As Integer
 
         Try
-            oHasher = New System.Text.UnicodeEncoding
+            oEncoding = New System.Text.UnicodeEncoding
             oSHA1Engine = New System.Security.Cryptography.SHA1Managed
             ' The file is decoded as UTF-16 text before hashing, so this result never matches
             ' sSHA1HashFromFile, which hashes the raw bytes.
@@ -718,7 +718,7 @@ Partial Public Class IOUtils
                 sStringAHashear = sStringAHashear.Substring(0, 512)
             End If
 
-            oBytesAHashear = oHasher.GetBytes(sStringAHashear)
+            oBytesAHashear = oEncoding.GetBytes(sStringAHashear)
             oHashedBytes = oSHA1Engine.ComputeHash(oBytesAHashear)
 
             ' Decimal byte values are joined with no separator, so the result is 20 to 60
@@ -731,7 +731,7 @@ Partial Public Class IOUtils
         Catch ex As Exception
             Throw ex
         Finally
-            oHasher = Nothing
+            oEncoding = Nothing
             oSHA1Engine = Nothing
             sStringAHashear = Nothing
             oFile = Nothing
@@ -739,7 +739,7 @@ Partial Public Class IOUtils
     End Function
 
     Public Shared Function sHashFromFile(ByVal sFileToHash As String) As String
-        Dim oHasher As System.Text.UnicodeEncoding
+        Dim oEncoding As System.Text.UnicodeEncoding
         Dim sHash As String
         Dim sStringAHashear As String
         Dim oHashedBytes() As Byte
@@ -748,7 +748,7 @@ Partial Public Class IOUtils
         Dim iIterator As Integer
 
         Try
-            oHasher = New System.Text.UnicodeEncoding
+            oEncoding = New System.Text.UnicodeEncoding
             oSHA1Engine = New System.Security.Cryptography.SHA1Managed
             sStringAHashear = readFileContentAsString(sFileToHash)
 
@@ -760,7 +760,7 @@ Partial Public Class IOUtils
                 sStringAHashear = sStringAHashear.Substring(0, 512)
             End If
 
-            oBytesAHashear = oHasher.GetBytes(sStringAHashear)
+            oBytesAHashear = oEncoding.GetBytes(sStringAHashear)
             oHashedBytes = oSHA1Engine.ComputeHash(oBytesAHashear)
 
             For iIterator = 0 To oHashedBytes.Length - 1
@@ -773,7 +773,7 @@ Partial Public Class IOUtils
             Log.Server.LogServer.SaveErrorInLogFile(ex, sFileToHash)
             Throw ex
         Finally
-            oHasher = Nothing
+            oEncoding = Nothing
             oSHA1Engine = Nothing
             sStringAHashear = Nothing
         End Try

@@ -48,14 +48,14 @@ Public Class Sms
     End Sub
 
     Private Function sURLRequest() As String
-        Dim um5Data As MD5
-        Dim ScodificacionAscii As ASCIIEncoding
+        Dim oMD5 As MD5
+        Dim oCodificacionAscii As ASCIIEncoding
         Dim sDigest As String
         Dim sURL As StringBuilder
 
         Try
-            um5Data = MD5.Create()
-            ScodificacionAscii = New ASCIIEncoding()
+            oMD5 = MD5.Create()
+            oCodificacionAscii = New ASCIIEncoding()
             ' This runs before the digest, so the digest is taken over the cleaned text that
             ' gets sent. It also overwrites the public Message field.
             RemoveSpecialCharactersFromMessage()
@@ -64,7 +64,7 @@ Public Class Sms
             ' password itself never appears in the URL. ASCII encoding turns any non-ASCII
             ' character into "?" before hashing.
             sDigest = TargetPhoneNumber & Message & Password
-            sDigest = sExaToString(um5Data.ComputeHash(ScodificacionAscii.GetBytes(sDigest)))
+            sDigest = sExaToString(oMD5.ComputeHash(oCodificacionAscii.GetBytes(sDigest)))
 
             ' This is only the initial capacity; the builder grows for longer URLs.
             sURL = New StringBuilder(2000)
@@ -81,8 +81,8 @@ Public Class Sms
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            ScodificacionAscii = Nothing
-            um5Data = Nothing
+            oCodificacionAscii = Nothing
+            oMD5 = Nothing
         End Try
         Return sURL.ToString()
     End Function
@@ -93,11 +93,11 @@ Public Class Sms
     ''' example, "Día: 5" becomes "Dia  5".
     ''' </summary>
     Private Sub RemoveSpecialCharactersFromMessage()
-        Dim carfaccioO() As Char = {"á", "é", "í", "ó", "ú"}
-        Dim carfaccioI() As Char = {"à", "è", "ì", "ò", "ù"}
-        Dim carfaccioII() As Char = {"ä", "ë", "ï", "ö", "ü"}
-        Dim carfaccioU() As Char = {"â", "ê", "î", "ô", "û"}
-        Dim carfaccio() As Char = {"a", "e", "i", "o", "u"}
+        Dim vocalesAgudas() As Char = {"á", "é", "í", "ó", "ú"}
+        Dim vocalesGraves() As Char = {"à", "è", "ì", "ò", "ù"}
+        Dim vocalesDieresis() As Char = {"ä", "ë", "ï", "ö", "ü"}
+        Dim vocalesCircunflejas() As Char = {"â", "ê", "î", "ô", "û"}
+        Dim vocales() As Char = {"a", "e", "i", "o", "u"}
         Dim caracteres() As Char = {",", ".", "-", ";", ":", "_", "[", "]", _
                                     "{", "}", "º", "ª", "!", Chr(34), "·", "$", _
                                     "%", "&", "/", "(", ")", "=", "?", "¿"}
@@ -111,10 +111,10 @@ Public Class Sms
 
         Try
             sMessageWithoutSpecialChars = Message
-            sMessageWithoutSpecialChars = ReplaceArray(carfaccioO, carfaccio, sMessageWithoutSpecialChars)
-            sMessageWithoutSpecialChars = ReplaceArray(carfaccioI, carfaccio, sMessageWithoutSpecialChars)
-            sMessageWithoutSpecialChars = ReplaceArray(carfaccioII, carfaccio, sMessageWithoutSpecialChars)
-            sMessageWithoutSpecialChars = ReplaceArray(carfaccioU, carfaccio, sMessageWithoutSpecialChars)
+            sMessageWithoutSpecialChars = ReplaceArray(vocalesAgudas, vocales, sMessageWithoutSpecialChars)
+            sMessageWithoutSpecialChars = ReplaceArray(vocalesGraves, vocales, sMessageWithoutSpecialChars)
+            sMessageWithoutSpecialChars = ReplaceArray(vocalesDieresis, vocales, sMessageWithoutSpecialChars)
+            sMessageWithoutSpecialChars = ReplaceArray(vocalesCircunflejas, vocales, sMessageWithoutSpecialChars)
             sMessageWithoutSpecialChars = ReplaceArray(caracteres, caracteres_sustituto, sMessageWithoutSpecialChars)
 
             Message = sMessageWithoutSpecialChars
@@ -152,13 +152,13 @@ Public Class Sms
     ''' </summary>
     Private Function sExaToString(ByVal oArray() As Byte) As String
         Dim ibyte As Byte
-        Dim ResultadoBd As StringBuilder
+        Dim sbResultado As StringBuilder
 
         Try
-            ResultadoBd = New StringBuilder(oArray.Length * 2)
+            sbResultado = New StringBuilder(oArray.Length * 2)
             For Each ibyte In oArray
-                ResultadoBd.Append(sCharExa(ibyte \ 16))
-                ResultadoBd.Append(sCharExa(ibyte Mod 16))
+                sbResultado.Append(sCharExa(ibyte \ 16))
+                sbResultado.Append(sCharExa(ibyte Mod 16))
             Next
         Catch ex As LogSavedException
             Throw ex
@@ -166,7 +166,7 @@ Public Class Sms
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
         End Try
-        Return ResultadoBd.ToString
+        Return sbResultado.ToString
     End Function
 
     Private Function sCharExa(ByVal ibyte As Byte) As String

@@ -534,29 +534,29 @@ Public Class Utilities
 		Const cmtThisMethod As String = "Round"
 		' ********************************************************************
 
-		Dim iAuxNumber As Double
+		Dim dAuxNumber As Double
 		Dim sAuxString As String
 		Dim MultFactor As Integer
 
 		Try
 			MultFactor = CType(10 ^ (iDecimalDigits + 1), Integer)
 
-			iAuxNumber = dNumber * MultFactor
-			iAuxNumber = System.Math.Truncate(iAuxNumber)
-			iAuxNumber = System.Math.Round(iAuxNumber)
+			dAuxNumber = dNumber * MultFactor
+			dAuxNumber = System.Math.Truncate(dAuxNumber)
+			dAuxNumber = System.Math.Round(dAuxNumber)
 
-			sAuxString = CType(iAuxNumber, String)
+			sAuxString = CType(dAuxNumber, String)
 			If sAuxString.EndsWith("5") Then
-				iAuxNumber = iAuxNumber + System.Math.Sign(iAuxNumber)
-				iAuxNumber /= MultFactor
-				iAuxNumber = System.Math.Round(iAuxNumber, iDecimalDigits)
+				dAuxNumber = dAuxNumber + System.Math.Sign(dAuxNumber)
+				dAuxNumber /= MultFactor
+				dAuxNumber = System.Math.Round(dAuxNumber, iDecimalDigits)
 
 			Else
-				iAuxNumber = System.Math.Round(dNumber, iDecimalDigits)
+				dAuxNumber = System.Math.Round(dNumber, iDecimalDigits)
 
 			End If
 
-			Round = iAuxNumber
+			Round = dAuxNumber
 		Catch ex As Exception
 			Throw ex
 		End Try
@@ -747,7 +747,7 @@ Public Class Utilities
 	Public Shared Function GeneraHash(ByVal sEntrada As String) As String
 		Const cmtThisMethod As String = "GeneraHash"
 		Dim byteValueToHash() As Byte
-		Dim myRijndaelManaged As System.Security.Cryptography.SHA512Managed
+		Dim oSHA512Engine As System.Security.Cryptography.SHA512Managed
 		Dim byteArrayHash() As Byte
 		Dim sHash As String
 
@@ -755,10 +755,10 @@ Public Class Utilities
 			' Créate the value to hash
 			byteValueToHash = System.Text.Encoding.UTF8.GetBytes(sEntrada)
 			' Create a new instance of the SHA512 object.
-			myRijndaelManaged = New System.Security.Cryptography.SHA512Managed()
+			oSHA512Engine = New System.Security.Cryptography.SHA512Managed()
 
 			' Get the hash value of the string.
-			byteArrayHash = myRijndaelManaged.ComputeHash(byteValueToHash)
+			byteArrayHash = oSHA512Engine.ComputeHash(byteValueToHash)
 
 			' Convirtiendo a cadena
 			sHash = BitConverter.ToString(byteArrayHash)
@@ -770,8 +770,8 @@ Public Class Utilities
 		Finally
 			' Frees resources
 			byteValueToHash = Nothing
-			If myRijndaelManaged IsNot Nothing Then myRijndaelManaged.Clear()
-			myRijndaelManaged = Nothing
+			If oSHA512Engine IsNot Nothing Then oSHA512Engine.Clear()
+			oSHA512Engine = Nothing
 		End Try
 	End Function
 

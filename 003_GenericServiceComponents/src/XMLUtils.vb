@@ -1490,7 +1490,7 @@ Public Class XmlUtils
     '
     ' oCharEncoding: one of the possible values of character sets
     Private Shared Function sGetEncoding(ByVal iCodePage As XMLCharEncoding) As String
-        Dim sEncoding As System.Text.Encoding
+        Dim oEncoding As System.Text.Encoding
         Dim sEncodingAttribute As String
 
         Try
@@ -1501,10 +1501,10 @@ Public Class XmlUtils
                 sGetEncoding = ""
             Else
                 ' get a reference to the encoding that uses the requested code page (char set)
-                sEncoding = System.Text.Encoding.GetEncoding(CInt(iCodePage))
+                oEncoding = System.Text.Encoding.GetEncoding(CInt(iCodePage))
 
                 ' this string will be used as the line "XML" in our XML document
-                sEncodingAttribute = "<?xml version=""1.0"" encoding=""" & sEncoding.BodyName & """?>"
+                sEncodingAttribute = "<?xml version=""1.0"" encoding=""" & oEncoding.BodyName & """?>"
 
                 sGetEncoding = sEncodingAttribute
             End If

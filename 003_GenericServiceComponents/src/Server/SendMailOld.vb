@@ -179,15 +179,15 @@ Public Class SendMailOld
     End Sub
     Public Sub Send()
         Try
-            Dim oMailServer As String
-            Dim oPassword As String
-            Dim oSmtpAuthenticate As String
+            Dim sUsuario As String
+            Dim sPassword As String
+            Dim sSmtpAuth As String
             ' Only this exact server name gets authenticated SSL with settings read from
             ' appSettings. A missing key gives Nothing.
             If Me.m_sMailServer = "smtp.gmail.com" Then
-                oMailServer = System.Configuration.ConfigurationSettings.AppSettings.Get("usuariocorreo")
-                oPassword = System.Configuration.ConfigurationSettings.AppSettings.Get("passwordcorreo")
-                oSmtpAuthenticate = System.Configuration.ConfigurationSettings.AppSettings.Get("smtpauthenticatecorreo")
+                sUsuario = System.Configuration.ConfigurationSettings.AppSettings.Get("usuariocorreo")
+                sPassword = System.Configuration.ConfigurationSettings.AppSettings.Get("passwordcorreo")
+                sSmtpAuth = System.Configuration.ConfigurationSettings.AppSettings.Get("smtpauthenticatecorreo")
                 ' The old entries are removed first because Fields.Add throws on a key that
                 ' already exists, which would happen on a second Send from the same instance.
                 m_oMailMessage.Fields.Remove(SMTP_AUTHENTICATE)
@@ -198,9 +198,9 @@ Public Class SendMailOld
             ' This must test the same condition as the block above, because these variables are
             ' only assigned there.
             If Me.m_sMailServer = "smtp.gmail.com" Then
-                m_oMailMessage.Fields.Add(SMTP_AUTHENTICATE, oSmtpAuthenticate)
-                m_oMailMessage.Fields.Add(SEND_USERNAME, oMailServer)
-                m_oMailMessage.Fields.Add(SEND_PASSWORD, oPassword)
+                m_oMailMessage.Fields.Add(SMTP_AUTHENTICATE, sSmtpAuth)
+                m_oMailMessage.Fields.Add(SEND_USERNAME, sUsuario)
+                m_oMailMessage.Fields.Add(SEND_PASSWORD, sPassword)
                 m_oMailMessage.Fields.Add(SMTP_USE_SSL, True)
             End If
             ' SmtpServer is shared, so it applies to the whole process and is set right before
