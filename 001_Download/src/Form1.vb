@@ -28,7 +28,6 @@ Public Class Form1
                     File.Delete(Dest)
                 End If
                 WebFileLoader = New Generic.ServiceComponents.WebFileLoader
-                Dim Name As String = IOUtils.GetFileNameFromPath(TextBox1.Text)
                 WebFileLoader.UpdateFile(TextBox1.Text, Dest)
                 ' If no file arrives and nothing throws, no message is shown.
                 If File.Exists(Dest) Then

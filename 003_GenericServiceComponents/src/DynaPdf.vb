@@ -40,10 +40,9 @@ Public Class DynaPdf
     Public Sub InsertSignField(ByVal sFile As String, ByVal sFileOutput As String,
                                ByVal sCodigoDocumento As String, ByVal sXmlStampValues As String)
         Try
-            Dim iRes As Integer
             Dim jsCode As String
-            Dim sNumberSing As String
-            Dim oDataSetInsertParameters As New DataSet
+            Dim iSignField As Integer
+            Dim oDataSetInsertParameters As DataSet
             Dim fX, fY As Single
             oDataSetInsertParameters = XmlUtils.GetDataSetFromXmlString(sXmlStampValues)
             If oDataSetInsertParameters.Tables("PositionImage") IsNot Nothing AndAlso
@@ -52,21 +51,21 @@ Public Class DynaPdf
                 fY = CType(oDataSetInsertParameters.Tables("PositionImage").Rows(0).Item("bgimage_Y"), Single)
             End If
             m_oCPDF.CreateNewPDFA(sFileOutput)
-            iRes = m_oCPDF.OpenImportFileA(sFile, CPDF.TPwdType.ptOpen, "")
+            m_oCPDF.OpenImportFileA(sFile, CPDF.TPwdType.ptOpen, "")
             m_oCPDF.SetImportFlags(CPDF.TImportFlags.ifImportAll)
             m_oCPDF.SetPageCoords(CPDF.TPageCoord.pcTopDown)
             m_oCPDF.ImportPDFFile(1, 1, 1)
             m_oCPDF.EditPage(1)
-            sNumberSing = m_oCPDF.CreateSigField(m_sNameFieldSign, -1, fY, fX, 4, 4)
-            m_oCPDF.SetFieldBorderWidth(CInt(sNumberSing), 0)
-            m_oCPDF.SetFieldFlags(CInt(sNumberSing), CPDF.TFieldFlags.ffPrint, False)
-            m_oCPDF.SetFieldFlags(CInt(sNumberSing), CPDF.TFieldFlags.ffNoView, False)
-            m_oCPDF.SetFieldColor(CInt(sNumberSing), CPDF.TFieldColor.fcTextColor, DynaPDFInt.TPDFColorSpace.csDeviceRGB, &HFF)
+            iSignField = m_oCPDF.CreateSigField(m_sNameFieldSign, -1, fY, fX, 4, 4)
+            m_oCPDF.SetFieldBorderWidth(iSignField, 0)
+            m_oCPDF.SetFieldFlags(iSignField, CPDF.TFieldFlags.ffPrint, False)
+            m_oCPDF.SetFieldFlags(iSignField, CPDF.TFieldFlags.ffNoView, False)
+            m_oCPDF.SetFieldColor(iSignField, CPDF.TFieldColor.fcTextColor, DynaPDFInt.TPDFColorSpace.csDeviceRGB, &HFF)
             jsCode = " var f = this.getField(""Firma1"");" & vbCrLf
             jsCode = jsCode & "f.hidden=true;" & vbCrLf
             jsCode = jsCode & "AFSignature_Format(""ALL"", new Array(""""));" & vbCrLf
-            Dim oAct As Long = m_oCPDF.CreateJSActionA(jsCode)
-            oAct = m_oCPDF.AddActionToObj(CPDF.TObjType.otField, CPDF.TObjEvent.oeOnFormat, oAct, CInt(sNumberSing))
+            Dim iAction As Integer = m_oCPDF.CreateJSActionA(jsCode)
+            m_oCPDF.AddActionToObj(CPDF.TObjType.otField, CPDF.TObjEvent.oeOnFormat, iAction, iSignField)
             m_oCPDF.EndPage()
             m_oCPDF.CloseFileEx("", Utilities.GeneraHash(sFile & " " & sCodigoDocumento),
             CPDF.TKeyLen.kl128bit, CPDF.TRestrictions.rsAssemble Or
@@ -83,15 +82,8 @@ Public Class DynaPdf
 
     Public Sub SecurizaPdf(ByVal sFile As String, ByVal sFileOutput As String, ByVal sCodigo As String)
         Try
-            Dim iRes As Integer
-            Dim jsCode As String
-            Dim sNumberSing As String
-            Dim oDataSetInsertParameters As DataSet
-            Dim fX, fY As Single
-
-
             m_oCPDF.CreateNewPDFA(sFileOutput)
-            iRes = m_oCPDF.OpenImportFileA(sFile, CPDF.TPwdType.ptOpen, "")
+            m_oCPDF.OpenImportFileA(sFile, CPDF.TPwdType.ptOpen, "")
             m_oCPDF.SetImportFlags(CPDF.TImportFlags.ifImportAll)
             m_oCPDF.SetPageCoords(CPDF.TPageCoord.pcTopDown)
             m_oCPDF.ImportPDFFile(1, 1, 1)
@@ -116,8 +108,7 @@ Public Class DynaPdf
                                   ByVal ErrType As Integer, ByRef DoBreak As Boolean) _
                                   Handles m_oCPDF.PDFError
         LogServer.SaveErrorInLogFile(Description)
-        Dim oLogException As LogSavedException = New LogSavedException
-        Throw oLogException
+        Throw New LogSavedException
     End Sub
 
     Public Sub Finalizar()

@@ -61,7 +61,7 @@ Partial Public Class IOUtils
             ' while "c:/temp" and relative paths like "data\x" do not.
             oUnidadesLog = System.IO.Directory.GetLogicalDrives()
 
-            For Each Unidad As Object In oUnidadesLog
+            For Each Unidad As String In oUnidadesLog
                 ' A match anywhere in the path counts, not only at its start.
                 If sPath.ToUpper.IndexOf(Unidad) >= 0 Then
                     bMatched = True
@@ -173,12 +173,12 @@ Partial Public Class IOUtils
 
         ' Backslash is tested first, so a path holding both separators is split on backslash
         ' only.
-        If sPath.IndexOf(Generic.ServiceComponents.IOUtils.PHYSICAL_SLASH) > -1 Then
-            sArrayPath = sPath.Split(CChar(Generic.ServiceComponents.IOUtils.PHYSICAL_SLASH))
+        If sPath.IndexOf(PHYSICAL_SLASH) > -1 Then
+            sArrayPath = sPath.Split(CChar(PHYSICAL_SLASH))
             bPathIsPhysical = True
             bPathIsVirtual = False
-        ElseIf sPath.IndexOf(Generic.ServiceComponents.IOUtils.VIRTUAL_SLASH) > -1 Then
-            sArrayPath = sPath.Split(CChar(Generic.ServiceComponents.IOUtils.VIRTUAL_SLASH))
+        ElseIf sPath.IndexOf(VIRTUAL_SLASH) > -1 Then
+            sArrayPath = sPath.Split(CChar(VIRTUAL_SLASH))
             ' bPathIsPhysical is True whenever a split happened; bPathIsVirtual only chooses
             ' which separator the trailing check uses.
             bPathIsPhysical = True
@@ -192,13 +192,13 @@ Partial Public Class IOUtils
             If bPathIsVirtual Then
                 ' A trailing separator leaves an empty last element, so the one before it is
                 ' returned. "a/b/c/" gives "c" and "C:\x\y" gives "y".
-                If sPath.EndsWith(Generic.ServiceComponents.IOUtils.VIRTUAL_SLASH) Then
+                If sPath.EndsWith(VIRTUAL_SLASH) Then
                     Return sArrayPath(sArrayPath.Length - 2)
                 Else
                     Return sArrayPath(sArrayPath.Length - 1)
                 End If
             Else
-                If sPath.EndsWith(Generic.ServiceComponents.IOUtils.PHYSICAL_SLASH) Then
+                If sPath.EndsWith(PHYSICAL_SLASH) Then
                     Return sArrayPath(sArrayPath.Length - 2)
                 Else
                     Return sArrayPath(sArrayPath.Length - 1)
@@ -245,21 +245,13 @@ Partial Public Class IOUtils
     ''' </summary>
     ''' <param name="sFullPath">Ruta</param>
     Public Shared Sub StartFile(ByVal sFullPath As String)
-        Dim oProcess As Process
-
         Try
-            oProcess = New System.Diagnostics.Process
             ' Process.Start opens the path through the shell, so documents open in their
             ' associated program as well as executables.
             Process.Start(sFullPath)
 
         Catch ex As Exception
             Throw ex
-        Finally
-            If Not oProcess Is Nothing Then
-                oProcess.Dispose()
-            End If
-            oProcess = Nothing
         End Try
     End Sub
 
@@ -451,7 +443,6 @@ Partial Public Class IOUtils
     End Sub
 
     Public Shared Sub CreateFile(ByVal oContent As Byte(), ByVal sFullFilePath As String)
-        Dim oEncoding As System.Text.Encoding
         Dim oFile As System.IO.FileStream
         Try
             ' FileMode.Create replaces any existing file. The stream is closed even when the
@@ -651,7 +642,6 @@ Partial Public Class IOUtils
         Dim oDfila As DataRow
         Dim ofile As IO.FileInfo
         Dim oHashesEnumerator As IEnumerator
-        Dim sStringAHashear As String
 
         Try
             ' A Nothing list returns Nothing instead of an empty table.
@@ -683,7 +673,6 @@ Partial Public Class IOUtils
         Finally
             oHashesEnumerator = Nothing
             ofile = Nothing
-            sStringAHashear = Nothing
         End Try
     End Function
 
@@ -784,7 +773,6 @@ Partial Public Class IOUtils
         Dim sha1 As System.Security.Cryptography.HashAlgorithm = Nothing
         Dim sha1hash() As Byte = Nothing
         Dim return_hash As String = ""
-        Dim bit_string As String = ""
         Try
             sha1 = New System.Security.Cryptography.SHA1CryptoServiceProvider
             ' The whole raw byte stream is hashed. FileShare.ReadWrite lets the file be opened
@@ -792,11 +780,10 @@ Partial Public Class IOUtils
             stream = New System.IO.FileStream(pathName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             sha1hash = sha1.ComputeHash(stream)
             stream.Close()
-            bit_string = BitConverter.ToString(sha1hash)
+            return_hash = BitConverter.ToString(sha1hash)
             ' BitConverter gives uppercase pairs joined by dashes; removing the dashes leaves
             ' 40 hex characters, e.g. "0A-1B" becomes "0A1B".
-            bit_string = bit_string.Replace("-", "")
-            return_hash = bit_string
+            return_hash = return_hash.Replace("-", "")
         Catch ex As Exception
             Throw ex
         Finally

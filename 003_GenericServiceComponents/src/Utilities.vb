@@ -277,7 +277,6 @@ Public Class Utilities
                 sTabla = sTabla & vbNewLine
             End If
             For i = 0 To dtable.Rows.Count - 1
-                j = 0
                 For j = 0 To dtable.Columns.Count - 1
                     sTabla = sTabla & dtable.Rows.Item(i).Item(j).ToString
                     If j < dtable.Columns.Count - 1 Then
@@ -300,7 +299,6 @@ Public Class Utilities
 
     Public Shared Function ExecuteCommandLineApp(ByVal sApplicationWithPath As String, ByVal bSincronous As Boolean, ByVal bVisible As Boolean) As Integer
         Dim oProcessInfo As ProcessStartInfo
-        Dim oProcess As Process
         Dim oProc As Process
 
 
@@ -318,7 +316,6 @@ Public Class Utilities
                 oProcessInfo.WindowStyle = ProcessWindowStyle.Hidden
 
             End If
-            oProcess = New Process
             oProc = Process.Start(oProcessInfo)
 
 
@@ -334,7 +331,6 @@ Public Class Utilities
     End Function
     Public Shared Function ExecuteCommandLineAppWithArguments(ByVal sApplicationWithPath As String, ByVal bSincronous As Boolean, ByVal bVisible As Boolean, ByVal sArguments As String) As Integer
         Dim oProcessInfo As ProcessStartInfo
-        Dim oProcess As Process
         Dim oProc As Process
 
         Try
@@ -350,7 +346,6 @@ Public Class Utilities
                 oProcessInfo.WindowStyle = ProcessWindowStyle.Hidden
 
             End If
-            oProcess = New Process
             oProc = Process.Start(oProcessInfo)
 
 
@@ -616,7 +611,6 @@ Public Class Utilities
     ' ver si las impresoras están configuradas para saber si podemos imprimir
     Public Shared Function PrintersAvailable() As Boolean
         Try
-            Dim oPrinterSettings As New PrinterSettings
             If PrinterSettings.InstalledPrinters.Count = 0 Then
                 PrintersAvailable = False
             Else
@@ -734,7 +728,7 @@ Public Class Utilities
 			End If
 
 
-			Return CInt(iResult)
+			Return iResult
 		Catch ex As Exception
 
 			Throw ex
@@ -915,7 +909,6 @@ Public Class Utilities
     ''' <remarks></remarks>
     Public Shared Function NumeroCaracteresLargosEnTexto(ByVal sTexto As String) As Integer
         Dim iInicial As Integer
-        Dim iPosicion As Integer
         Dim iCaracteres As Integer
         Dim sCadena As String
 

@@ -669,8 +669,8 @@ Public Class XmlUtils
         ' Core of the string-returning transform. The XML and XSL can each be given as content or
         ' as a path, and xslargs may be Nothing to run with the stylesheet's own parameter
         ' defaults.
-        Dim xdoc As New XmlDocument
-        Dim xsltTransform As New XslTransform
+        Dim xdoc As XmlDocument
+        Dim xsltTransform As XslTransform
         Dim strmElem As MemoryStream
         Dim wtr As XmlTextWriter
 
@@ -739,8 +739,8 @@ Public Class XmlUtils
 
         ' File-writing form of the transform. It takes no stylesheet arguments and returns
         ' nothing. The result exists only in sOutputFilePath.
-        Dim xdoc As New XmlDocument
-        Dim xsltTransform As New XslTransform
+        Dim xdoc As XmlDocument
+        Dim xsltTransform As XslTransform
         Dim wtr As XmlTextWriter
 
         Try
@@ -862,7 +862,6 @@ Public Class XmlUtils
             strStream.Position = 0
             tr = New StreamReader(strStream, System.Text.Encoding.Unicode)
 
-            xmlDataAndSchema = New String(" "c, CInt(strStream.Length))
             xmlDataAndSchema = tr.ReadToEnd
             Return xmlDataAndSchema
         Catch ex As Exception
@@ -1017,7 +1016,7 @@ Public Class XmlUtils
         Dim xnCurr, xnNew As XmlNode
         Dim dReg As DataRow
         Dim xdoc As XmlDocument
-        Dim iCol, iFila As Integer
+        Dim iCol As Integer
         Dim sColName, sValue As String
 
         Try
@@ -1241,8 +1240,8 @@ Public Class XmlUtils
 
         ' Same pipeline as XSLTransformation with no stylesheet arguments. The output is decoded
         ' as UTF-8 to match the writer, which is given no encoding.
-        Dim xdoc As New XmlDocument
-        Dim xsltTransform As New XslTransform
+        Dim xdoc As XmlDocument
+        Dim xsltTransform As XslTransform
         Dim strmElem As MemoryStream
         Dim wtr As XmlTextWriter
         Dim sResult As String
@@ -1289,7 +1288,7 @@ Public Class XmlUtils
         Dim xnCurr, xnNew As XmlNode
         Dim dReg As DataRow
         Dim xdoc As XmlDocument
-        Dim iCol, iFila As Integer
+        Dim iCol As Integer
         Dim sColName, sValue As String
 
         Try

@@ -47,8 +47,8 @@ Imports System.Runtime.Serialization
     Public Sub New(ByVal info As SerializationInfo, ByVal _
     context As StreamingContext)
         Try
-            m_dNumber = CDbl(info.GetDouble("Value"))
-            m_bIsNothing = CBool(info.GetBoolean("isNothing"))
+            m_dNumber = info.GetDouble("Value")
+            m_bIsNothing = info.GetBoolean("isNothing")
         Catch ex As Exception
             Throw ex
         End Try

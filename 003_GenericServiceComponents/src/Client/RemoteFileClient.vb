@@ -87,7 +87,6 @@ Namespace Client
                 End If
                 Return bRes
             Catch oEx As Exception
-                bRes = True
                 Throw oEx
             Finally
                 If Not oReader Is Nothing Then
