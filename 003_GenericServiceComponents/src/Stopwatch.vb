@@ -87,9 +87,7 @@ Public Class Stopwatch
 
         Try
             dStoppingTime = DateTime.Now.Ticks
-            ' Ticks are 100-nanosecond units, so dividing by 10,000,000 gives seconds:
-            ' 25,000,000 ticks is 2.5 seconds.
-            dSpentTime = (dStoppingTime - dStartingTime) / 10000000
+            dSpentTime = (dStoppingTime - dStartingTime) / TimeSpan.TicksPerSecond
         Catch ex As Exception
             Throw ex
         End Try

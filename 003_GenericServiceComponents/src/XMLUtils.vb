@@ -1520,13 +1520,13 @@ Public Class XmlUtils
     ''' </summary>
     Public Shared Function SetValueAppSettings(ByVal key As String, ByVal value As String) As Boolean
         Dim xmlDoc As New XmlDocument()
-        ' [2B] override target file with the one in the current folder
+        ' override target file with the one in the current folder
         loadConfigDoc(xmlDoc)
         ' retrieve the appSettings node
         node = xmlDoc.SelectSingleNode("//appSettings")
         ' raise exception if node not found
         If node Is Nothing Then
-            ' [4] throw an exception instead of returning false
+            ' throw an exception instead of returning false
             Throw New InvalidOperationException("appSettings section not found")
         End If
         ' A missing appSettings section throws above, before this Try. Any failure from here on,
@@ -1561,13 +1561,13 @@ Public Class XmlUtils
     ''' </summary>
     Public Shared Function SetValueDatabase(ByVal key As String, ByVal value As String) As Boolean
         Dim xmlDoc As New XmlDocument()
-        ' [2B] override target file with the one in the current folder
+        ' override target file with the one in the current folder
         loadConfigDoc(xmlDoc)
         ' retrieve the Databases node
         node = xmlDoc.SelectSingleNode("//Databases")
         ' raise exception if node not found
         If node Is Nothing Then
-            ' [4] throw an exception instead of returning false
+            ' throw an exception instead of returning false
             Throw New InvalidOperationException("Databases section not found")
         End If
         Try
@@ -1618,14 +1618,14 @@ Public Class XmlUtils
         Try
             Dim xmlDoc As New XmlDocument()
 
-            ' [2B] override target file with the one in the current folder
+            ' override target file with the one in the current folder
             loadConfigDoc(xmlDoc)
 
             ' retrieve the appSettings node
             node = xmlDoc.SelectSingleNode("//appSettings")
             ' raise exception if node not found
             If node Is Nothing Then
-                ' [4] throw an exception instead of returning false
+                ' throw an exception instead of returning false
                 Throw New InvalidOperationException("appSettings section not found")
             End If
             ' remove the 'add' element with the appropriate key
